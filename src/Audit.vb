@@ -212,8 +212,8 @@ Public Class Audit
 
     ''' <summary>
     ''' Only SmtpException becomes False. Other errors propagate to the caller, such as a malformed
-    ''' address rejected by Add. No From address is set here, so it must come from the application's
-    ''' mail settings.
+    ''' address rejected by Add. The server is the setting SMTP_SERVER; no From address or port is
+    ''' set here, so they must come from the application's mail settings.
     ''' </summary>
     Public Shared Function SendEMail(ByVal strTo As String, ByVal strSubject As String, ByVal strBody As String, Optional ByVal strCC As String = "", Optional ByVal strBCC As String = "") As Boolean
 
@@ -233,7 +233,7 @@ Public Class Audit
             msg.Subject = strSubject
             msg.Body = strBody
 
-            Dim smtp As New Net.Mail.SmtpClient("10.11.127.54")
+            Dim smtp As New Net.Mail.SmtpClient(My.Settings.SMTP_SERVER)
             smtp.Send(msg)
 
             Return True

@@ -267,5 +267,36 @@ Namespace My
                 Return CType(Me("KeyCodeConnectionString"),String)
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("LDAP://{0}")>  _
+        Public ReadOnly Property LDAP_PATH() As String
+            Get
+                Return CType(Me("LDAP_PATH"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("10.11.127.54")>  _
+        Public ReadOnly Property SMTP_SERVER() As String
+            Get
+                Return CType(Me("SMTP_SERVER"),String)
+            End Get
+        End Property
     End Class
+    
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+    Friend Module MySettingsProperty
+        
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.PrilaTor.My.MySettings
+            Get
+                Return Global.PrilaTor.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
