@@ -18,6 +18,9 @@ Module Program
         Console.WriteLine("Signed in: " & Audit.GetFullUserName(user) & " <" & Audit.GetUserEmail(user) & ">")
         Console.WriteLine("In HM-EU\Finance: " & Audit.IsCurrentUserInGroup("Finance"))
         Console.WriteLine("Mail sent: " & Audit.SendEMail(Audit.GetUserEmail(user), "Example", "Sent by the example."))
+
+        Console.WriteLine("SQL Server says: " & SQLDB.ExecuteSQL("select 'hello from ' || DATABASE() from dual", SQLDB.DB_RETURN_TYPE.DB_RETURN_ROW1_COL1,
+                                                                 SQLDB.DB_NAME.HSM, SQLDB.DB_REGION.DEV, SQLDB.CONNECT_TYPE.APP))
     End Sub
 
 End Module

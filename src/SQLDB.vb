@@ -190,7 +190,7 @@ Public Class SQLDB
         Else
             mCommand.Transaction = mtransaction
         End If
-        Dim reader As IDataReader
+        Dim reader As IDataReader = Nothing
         Dim startTime As Long
         Dim endTime As Long
 
@@ -203,7 +203,8 @@ Public Class SQLDB
             Dim milliseconds As Long = elapsedSpan.Milliseconds
 
         Finally
-            If Not IsInTransaction And pBehavior = CommandBehavior.CloseConnection Then
+            ' A returned reader keeps the connection; with CloseConnection, closing the reader closes it.
+            If Not IsInTransaction And reader Is Nothing Then
                 mConnection.Close()
             End If
         End Try
@@ -375,7 +376,7 @@ Public Class SQLDB
             value = ""
         End If
         Dim parameter As SqlParameter = _
-              New SqlParameter(name, SqlDbType.SmallInt, size)
+              New SqlParameter(name, SqlDbType.VarChar, size)
 
         parameter.Value = IIf(value = "", DBNull.Value, value)
         Return parameter
