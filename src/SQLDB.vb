@@ -190,7 +190,7 @@ Public Class SQLDB
         Else
             mCommand.Transaction = mtransaction
         End If
-        Dim reader As IDataReader = Nothing
+        Dim reader As IDataReader
         Dim startTime As Long
         Dim endTime As Long
 

@@ -78,7 +78,8 @@ Module TdsServer
                     Send()
                     message = ReadMessage(type)
                 Loop
-            Catch ex As IOException
+            Catch ex As Exception
+                ' A session that fails ends alone; the front end goes on serving the others.
             Finally
                 If Db IsNot Nothing Then Db.Dispose()
                 Client.Close()
