@@ -20,7 +20,7 @@ Public Class Audit
         Dim UserDomainRawData() As String
         UserData = System.Threading.Thread.CurrentPrincipal.Identity.Name.Split("\"c)
         UserDomainRawData = UserData(0).Split("-"c)
-        GetCurrentUserDomain = UserDomainRawData(1)
+        GetCurrentUserDomain = UserDomainRawData(UserDomainRawData.Length - 1)
     End Function
 
     Public Shared Function GetFullUserName(ByVal AccountName As String) As String
@@ -31,11 +31,10 @@ Public Class Audit
 
         On Error Resume Next
 
-        strUserDomain = GetCurrentUserDomain()
+        strUserDomain = GetUserDomain(AccountName)
 
         Dim UserData As LDAP.Colleague
 
-        ' The lookup uses the signed-in user's domain, not a domain resolved for AccountName.
         UserData = LDAP.Lookup(AccountName, strUserDomain)
 
         strFirstName = UserData.FirstName
@@ -219,24 +218,26 @@ Public Class Audit
 
         Try
 
-            Dim msg As New Net.Mail.MailMessage
-            msg.To.Add(strTo)
+            Using msg As New Net.Mail.MailMessage
+                msg.To.Add(strTo)
 
-            If Not strCC = "" Then
-                msg.CC.Add(strCC)
-            End If
+                If Not strCC = "" Then
+                    msg.CC.Add(strCC)
+                End If
 
-            If Not strBCC = "" Then
-                msg.Bcc.Add(strBCC)
-            End If
+                If Not strBCC = "" Then
+                    msg.Bcc.Add(strBCC)
+                End If
 
-            msg.Subject = strSubject
-            msg.Body = strBody
+                msg.Subject = strSubject
+                msg.Body = strBody
 
-            Dim smtp As New Net.Mail.SmtpClient(My.Settings.SMTP_SERVER)
-            smtp.Send(msg)
+                Using smtp As New Net.Mail.SmtpClient(My.Settings.SMTP_SERVER)
+                    smtp.Send(msg)
+                End Using
 
-            Return True
+                Return True
+            End Using
 
 
         Catch ex As Net.Mail.SmtpException

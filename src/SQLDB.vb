@@ -118,9 +118,11 @@ Public Class SQLDB
                 Return DBNull.Value
             End If
             Return value
+        ElseIf Not TypeOf (value) Is System.Data.SqlTypes.INullable Then
+            ' Other plain values, such as Decimal, Double, Date, Boolean or DBNull, are returned too.
+            Return value
         Else
-            ' Any other value is read through its Value member by late binding, so it must be an
-            ' object that has one, such as an SqlTypes value.
+            ' Any other SqlTypes value is read through its Value member by late binding.
             Return value.Value
         End If
     End Function
@@ -136,14 +138,17 @@ Public Class SQLDB
         End Get
     End Property
     ''' <summary>
-    ''' Replaces any earlier command. The parameter list is kept as it is.
+    ''' Replaces any earlier command. The parameter list is kept as it is, and taken from the earlier
+    ''' command so that the next one can hold it.
     ''' </summary>
     Public Sub CreateCommand(ByVal spName As String)
+        If Not mCommand Is Nothing Then mCommand.Parameters.Clear()
         mCommand = mConnection.CreateCommand()
         mCommand.CommandText = spName
         mCommand.CommandType = CommandType.StoredProcedure
     End Sub
     Public Sub CreateCommandSql(ByVal sqlString As String)
+        If Not mCommand Is Nothing Then mCommand.Parameters.Clear()
         mCommand = mConnection.CreateCommand()
         mCommand.CommandText = sqlString
         mCommand.CommandType = CommandType.Text
@@ -166,8 +171,9 @@ Public Class SQLDB
             Dim endTime As Long
 
             startTime = DateTime.Now.Ticks
-            ' An SqlParameter can belong to only one command's collection. Running a second
-            ' command with the same list throws ArgumentException.
+            ' An SqlParameter can belong to only one command's collection, so a command that runs
+            ' again first lets go of the list.
+            mCommand.Parameters.Clear()
             mCommand.Parameters.AddRange(mParams.ToArray)
             mCommand.ExecuteNonQuery()
             endTime = DateTime.Now.Ticks
@@ -196,6 +202,7 @@ Public Class SQLDB
 
         Try
             startTime = DateTime.Now.Ticks
+            mCommand.Parameters.Clear()
             mCommand.Parameters.AddRange(mParams.ToArray)
             reader = mCommand.ExecuteReader(pBehavior)
             endTime = DateTime.Now.Ticks
@@ -229,6 +236,7 @@ Public Class SQLDB
         ' This overload always wraps the query, whatever returnType is, and sends the instance
         ' parameters.
         sql = "select * from (" & sql & ") where ROWNUM <= " & maxRows
+        If Not mCommand Is Nothing Then mCommand.Parameters.Clear()
         Return ExecuteSQL(sql, mParams.ToArray(), returnType, mConnectionString)
     End Function
     Public Shared Function ExecuteSQL_Page(ByVal sql As String, ByVal returnType As DB_RETURN_TYPE, ByVal DBName As SQLDB.DB_NAME, ByVal DBRegion As SQLDB.DB_REGION, ByVal ConnectType As SQLDB.CONNECT_TYPE, ByVal fromRow As Integer, ByVal toRow As Integer) As Object
@@ -272,7 +280,7 @@ Public Class SQLDB
 
     Public Function ExecuteSQL(ByVal sql As String, ByVal returnType As DB_RETURN_TYPE) As Object
         Dim DBConnectionString As String = mConnectionString
-
+        If Not mCommand Is Nothing Then mCommand.Parameters.Clear()
 
         Return ExecuteSQL(sql, mParams.ToArray(), returnType, DBConnectionString)
     End Function
@@ -285,7 +293,7 @@ Public Class SQLDB
         Dim returnValue As Object = Nothing
 
         Dim cn As New SqlConnection(dbConnectionString)
-        Dim cm As SqlCommand
+        Dim cm As SqlCommand = Nothing
         Dim dba As SqlDataAdapter = Nothing
         Try
             If cn.State <> ConnectionState.Open Then
@@ -322,7 +330,7 @@ Public Class SQLDB
                     returnValue = returnTable
                 End If
             ElseIf returnType = DB_RETURN_TYPE.DB_RETURN_DATAREADER Then
-                returnValue = cm.ExecuteReader()
+                returnValue = cm.ExecuteReader(CommandBehavior.CloseConnection)
 
             Else
                 returnTable = Nothing
@@ -336,10 +344,13 @@ Public Class SQLDB
             Throw ex
         Finally
             Try
-                ' The connection stays open for a reader, because closing it would end the reader.
+                ' The connection stays open for a reader, because closing it would end the reader;
+                ' closing the reader closes it.
                 If returnType <> DB_RETURN_TYPE.DB_RETURN_DATAREADER Then
                     cn.Close()
                 End If
+                ' The parameters are let go, so that the instance can send them again.
+                If Not cm Is Nothing Then cm.Parameters.Clear()
 
                 ' SqlExceptions raised while cleaning up are dropped so they cannot replace the
                 ' result or the original exception.
@@ -386,7 +397,7 @@ Public Class SQLDB
             value = ""
         End If
         Dim parameter As SqlParameter = _
-               New SqlParameter(name, SqlDbType.Variant, size)
+               New SqlParameter(name, SqlDbType.Char, size)
         ' Pads with spaces up to size, so "AB" with size 5 is sent as "AB   ". Longer text is not
         ' cut.
         parameter.Value = IIf(value.Equals(""), DBNull.Value, value.PadRight(size))

@@ -14,6 +14,9 @@ Public Class AuditTests
     Public Sub CurrentUserAndDomainComeFromThePrincipal()
         Assert.Equal("jsmith", Audit.GetCurrentUser())
         Assert.Equal("EU", Audit.GetCurrentUserDomain())
+        ' A domain with no hyphen, as HMG in the group check, is kept whole.
+        Thread.CurrentPrincipal = New GenericPrincipal(New GenericIdentity("HMG\mbrown"), New String() {})
+        Assert.Equal("HMG", Audit.GetCurrentUserDomain())
     End Sub
 
     <Fact>
@@ -25,10 +28,11 @@ Public Class AuditTests
     End Sub
 
     <Fact>
-    Public Sub FullUserNameProperCasesTheLastNameInTheSignedInUsersDomain()
+    Public Sub FullUserNameProperCasesTheLastNameInTheAccountsDomain()
         Assert.Equal("John Smith", Audit.GetFullUserName("jsmith"))
         ' alee is not in EU, the signed-in user's domain.
-        Assert.Equal(" ", Audit.GetFullUserName("alee"))
+        Assert.Equal("Ann Lee", Audit.GetFullUserName("alee"))
+        Assert.Equal(" ", Audit.GetFullUserName("nobody"))
     End Sub
 
     <Fact>

@@ -45,12 +45,16 @@ Public Class SQLDBTests
 
     <Fact>
     Public Sub ExecuteSQLReturnsADataReader()
-        Using reader As SqlDataReader = Run("select n from numbers where n between 7 and 8", SQLDB.DB_RETURN_TYPE.DB_RETURN_DATAREADER)
+        Dim session As Object
+        Using reader As SqlDataReader = Run("select n, connection_id() from numbers where n between 7 and 8", SQLDB.DB_RETURN_TYPE.DB_RETURN_DATAREADER)
             Assert.True(reader.Read())
             Assert.Equal(7, reader.GetInt32(0))
+            session = reader(1)
             Assert.True(reader.Read())
             Assert.False(reader.Read())
         End Using
+        ' Closing the reader gives its connection back to the pool, so the next call reuses it.
+        Assert.Equal(session, Run("select connection_id()", SQLDB.DB_RETURN_TYPE.DB_RETURN_ROW1_COL1))
     End Sub
 
     <Fact>
@@ -104,6 +108,12 @@ Public Class SQLDBTests
         db.SetDirection(1, ParameterDirection.Output)
         db.ExecCommand()
         Assert.Equal(5L, db.GetValue(1))
+        Assert.Equal(2.5, db.GetValue(0))
+        ' A second command on the instance takes the same parameter list.
+        db.SetValue(0, 4)
+        db.CreateCommand("double_it")
+        db.ExecCommand()
+        Assert.Equal(8L, db.GetValue(1))
     End Sub
 
     <Fact>
@@ -126,6 +136,8 @@ Public Class SQLDBTests
         Dim db As SQLDB = NewHSM()
         db.Parameters.Add(SQLDB.SQLParameter("@n", 12))
         Assert.Equal("row 12", db.ExecuteSQL("select name from numbers where n = @n", SQLDB.DB_RETURN_TYPE.DB_RETURN_ROW1_COL1))
+        db.SetValue(0, 13)
+        Assert.Equal("row 13", db.ExecuteSQL("select name from numbers where n = @n", SQLDB.DB_RETURN_TYPE.DB_RETURN_ROW1_COL1))
         Dim limited As SQLDB = NewHSM()
         limited.Parameters.Add(SQLDB.SQLParameter("@n", 30))
         Dim table As DataTable = limited.ExecuteSQL("select n from numbers where n > @n", SQLDB.DB_RETURN_TYPE.DB_RETURN_DATATABLE, SQLDB.CONNECT_TYPE.APP, 3)
@@ -174,6 +186,7 @@ Public Class SQLDBTests
         Dim row As DataRow = CType(Run("select * from stored", SQLDB.DB_RETURN_TYPE.DB_RETURN_DATATABLE), DataTable).Rows(0)
         Assert.Equal(New Object() {DBNull.Value, DBNull.Value, "Smith", "AB   ", DBNull.Value, DBNull.Value, 7L, DBNull.Value, 0L,
                                    DBNull.Value, 1.5, 0D, 9, DBNull.Value, #3/5/2024 10:30:00 AM#}, row.ItemArray)
+        Assert.Equal(SqlDbType.Char, CType(SQLDB.CreateCharParam("@char_padded", "AB", 5), SqlParameter).SqlDbType)
     End Sub
 
     <Fact>
