@@ -167,18 +167,11 @@ Public Class SQLDB
         End If
 
         Try
-            Dim startTime As Long
-            Dim endTime As Long
-
-            startTime = DateTime.Now.Ticks
             ' An SqlParameter can belong to only one command's collection, so a command that runs
             ' again first lets go of the list.
             mCommand.Parameters.Clear()
             mCommand.Parameters.AddRange(mParams.ToArray)
             mCommand.ExecuteNonQuery()
-            endTime = DateTime.Now.Ticks
-            Dim elapsedSpan As New TimeSpan(endTime - startTime)
-            Dim milliseconds As Long = elapsedSpan.Milliseconds
         Finally
             ' Outside a transaction each call opens and closes the connection. Inside one, the
             ' connection stays open for the next command.
@@ -197,18 +190,11 @@ Public Class SQLDB
             mCommand.Transaction = mtransaction
         End If
         Dim reader As IDataReader
-        Dim startTime As Long
-        Dim endTime As Long
 
         Try
-            startTime = DateTime.Now.Ticks
             mCommand.Parameters.Clear()
             mCommand.Parameters.AddRange(mParams.ToArray)
             reader = mCommand.ExecuteReader(pBehavior)
-            endTime = DateTime.Now.Ticks
-            Dim elapsedSpan As New TimeSpan(endTime - startTime)
-            Dim milliseconds As Long = elapsedSpan.Milliseconds
-
         Finally
             ' A returned reader keeps the connection; with CloseConnection, closing the reader closes it.
             If Not IsInTransaction And reader Is Nothing Then
@@ -279,10 +265,8 @@ Public Class SQLDB
     End Function
 
     Public Function ExecuteSQL(ByVal sql As String, ByVal returnType As DB_RETURN_TYPE) As Object
-        Dim DBConnectionString As String = mConnectionString
         If Not mCommand Is Nothing Then mCommand.Parameters.Clear()
-
-        Return ExecuteSQL(sql, mParams.ToArray(), returnType, DBConnectionString)
+        Return ExecuteSQL(sql, mParams.ToArray(), returnType, mConnectionString)
     End Function
     ''' <summary>
     ''' Opens a fresh connection per call, so it never joins the instance transaction.
@@ -314,7 +298,6 @@ Public Class SQLDB
 
             ' For ROW1_COL1 the whole result is loaded and only the first cell is kept.
             If returnType = DB_RETURN_TYPE.DB_RETURN_DATATABLE Or returnType = DB_RETURN_TYPE.DB_RETURN_ROW1_COL1 Then
-                Dim ds As New DataSet
                 returnTable = New DataTable
                 dba = New SqlDataAdapter(cm)
                 dba.Fill(returnTable)
