@@ -1,6 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.IO
-
 Public Class Audit
 
     Public Enum SECURITY_ACTION
